@@ -1,0 +1,15 @@
+namespace RZ.My
+{
+    [System.CodeDom.Compiler.GeneratedCode("MyTemplate", "8.0.0.0")]
+    [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Never)]
+    internal class MyComputer
+        : Microsoft.VisualBasic.Devices.Computer
+    {
+        [System.Diagnostics.DebuggerHidden()]
+        [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Never)]
+        public MyComputer() :
+                base()
+        {
+        }
+    }
+}
