@@ -790,8 +790,8 @@ Public Class RZHelper
             End If
         Next
         Dim file_count As Integer = 0
-        ' This offset is an Integer and ndiv takes Integer arguments, so fs must be shorter than
-        ' 2^31 bytes or the arithmetic overflows.
+        ' This offset is an Integer, so fs must be shorter than 2^31 bytes or the arithmetic
+        ' overflows.
         Dim Intotalfilelength As Integer = 0
 
 
@@ -799,7 +799,7 @@ Public Class RZHelper
         Dim filelength As Long = fs.Length
         Dim m1 As Integer = 0
 
-        Do While ndiv(filelength, BufferSz) <> 0
+        Do While filelength \ BufferSz + 1 <> 0
             fs.Seek(Intotalfilelength, SeekOrigin.Begin)
             Dim tempReader As New BinaryReader(fs)
 
@@ -1073,12 +1073,13 @@ Public Class RZHelper
                     Continue For
                 Else
                     ladd = i
+                    equal = 1
                     For j = i + 1 To h_cluster.chunks.Length - 1
                         If h_cluster.chunks(j).chunk_index = h_cluster.chunks(i).chunk_index Then
                             equal = 0
                             addstart = 4 + l
                             For z = 0 To i - 1
-                                If h_cluster.chunks(i).chunk_index < i Then
+                                If h_cluster.chunks(z).chunk_index < z Then
                                     Continue For
                                 Else
                                     addstart += h_cluster.chunks(z).chunk_length
@@ -1143,12 +1144,13 @@ Public Class RZHelper
                     Continue For
                 Else
                     ladd = i
+                    equal = 1
                     For j = i + 1 To h_cluster.chunks.Length - 1
                         If h_cluster.chunks(j).chunk_index = h_cluster.chunks(i).chunk_index Then
                             equal = 0
                             addstart = 4 + l
                             For z = 0 To i - 1
-                                If h_cluster.chunks(i).chunk_index < i Then
+                                If h_cluster.chunks(z).chunk_index < z Then
                                     Continue For
                                 Else
                                     addstart += h_cluster.chunks(z).chunk_length
@@ -1252,7 +1254,7 @@ Public Class RZHelper
                             tempEqual = 0
                             addstart = 4 + l
                             For z = 0 To i - 1
-                                If h_cluster.chunks(i).chunk_index < i Then
+                                If h_cluster.chunks(z).chunk_index < z Then
                                     Continue For
                                 Else
                                     addstart += h_cluster.chunks(z).chunk_length
@@ -1322,7 +1324,7 @@ Public Class RZHelper
 
         Dim count2 As Integer = 0
 
-        Do While ndiv(lc_length, BufferSz) <> 0
+        Do While lc_length \ BufferSz + 1 <> 0
 
             fs.Seek(addstart, SeekOrigin.Begin)
             Dim tempReader As New BinaryReader(fs)
@@ -1564,7 +1566,7 @@ Public Class RZHelper
                             tempEqual = 0
                             addstart = 4 + l
                             For z = 0 To i - 1
-                                If h_cluster.chunks(i).chunk_index < i Then
+                                If h_cluster.chunks(z).chunk_index < z Then
                                     Continue For
                                 Else
                                     addstart += h_cluster.chunks(z).chunk_length
