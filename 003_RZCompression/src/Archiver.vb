@@ -219,7 +219,7 @@ Public Class Archiver
     End Sub
 
     ''' <summary>
-    ''' Writes the archive anew into a temporary file, then over the archive, and reads it back.
+    ''' Writes the archive anew into a temporary file, then copies it over the archive.
     ''' </summary>
     Private Sub Save(ByVal files As List(Of RZfileinfo))
         Dim temp As String = NewTemp()
@@ -229,8 +229,11 @@ Public Class Archiver
             For Each g In groups
                 WriteGroup(s, g)
             Next
+            s.Seek(0, SeekOrigin.Begin)
+            Using target As New FileStream(path, FileMode.Create)
+                s.CopyTo(target)
+            End Using
         End Using
-        File.Copy(temp, path, True)
     End Sub
 
     ''' <summary>
