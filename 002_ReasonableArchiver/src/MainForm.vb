@@ -483,10 +483,10 @@ Public Class MainForm
     End Function
 
     ''' <summary>
-    ''' Common prefix by characters, not by path segments, over every path; paths must hold at least
-    ''' one element. Example: "C:\a\b\x.txt" and "C:\a\c\y.txt" first differ at the sixth character,
-    ''' giving "C:\a\" and, with the trailing separator dropped, "C:\a". Comparison is
-    ''' case-sensitive.
+    ''' Common folder over every path, cut at the last separator before the first difference; paths
+    ''' must hold at least one element. Example: "C:\a\b1\x.txt" and "C:\a\b2\y.txt" first differ at
+    ''' the seventh character, giving "C:\a\" and, with the trailing separator dropped, "C:\a".
+    ''' Comparison is case-sensitive.
     ''' </summary>
     Private Function getFileStructureRoot(ByVal paths() As String) As String
         Dim index As Integer
@@ -496,9 +496,9 @@ Public Class MainForm
 
             index = 1
 
-            While index < spath.Length
+            While index <= spath.Length
                 If String.Compare(spath, 0, path, 0, index) <> 0 Then
-                    spath = path.Substring(0, index - 1)
+                    spath = path.Substring(0, path.LastIndexOf(System.IO.Path.DirectorySeparatorChar, index - 2) + 1)
                     Exit While
                 End If
 
