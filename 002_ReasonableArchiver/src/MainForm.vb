@@ -1665,11 +1665,10 @@ Public Class MainForm
         If extractFileList.Length = 0 Then
             ' extract all file
 
-            For Each entry As String In extractFileList
-                target = z.GetEntry(entry)
+            For Each target In z
                 Dim outName As String = extractPath & target.Name
                 ' Entries resolving outside the target folder are skipped without notice.
-                If isInsideFolder(_targetPath, outName) Then
+                If target.IsFile AndAlso isInsideFolder(_targetPath, outName) Then
                     SaveFile(z.GetInputStream(target), outName, target.Size, False)
                 End If
             Next
@@ -1750,7 +1749,7 @@ Public Class MainForm
             Exit Sub
         End If
 
-        If checkStreamLength And stream.Length <= 0 Then
+        If checkStreamLength AndAlso stream.Length <= 0 Then
             Exit Sub
         End If
 

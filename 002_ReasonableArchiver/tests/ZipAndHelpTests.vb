@@ -1,0 +1,85 @@
+''' <summary>
+''' Zip files in the window, and its Help.
+''' </summary>
+Public Class ZipAndHelpTests
+
+    Private Shared Function MakeZip(ByVal w As Window) As String
+        Dim zip As String = Path.Combine(w.Folder, "photos.zip")
+        Using s As New ZipOutputStream(IO.File.Create(zip))
+            For Each entry In {"a.txt", "sub/", "sub/b.txt", "../outside.txt"}
+                s.PutNextEntry(New ZipEntry(entry))
+                If Not entry.EndsWith("/") Then
+                    Dim data = Text.Encoding.ASCII.GetBytes("data of " & entry)
+                    s.Write(data, 0, data.Length)
+                End If
+            Next
+        End Using
+        Return zip
+    End Function
+
+    <Fact>
+    Public Sub OpensAZipAndListsItsEntries()
+        Using w As New Window
+            Dim zip = MakeZip(w)
+            w.Form.DoOpenArchive(zip)
+            Assert.Equal({"a.txt", "sub/b.txt", "../outside.txt"}, w.Listed)
+            Assert.Equal({"b.txt", "17"}, {w.Form.FileList.Items(1).SubItems(1).Text, w.Form.FileList.Items(1).SubItems(3).Text})
+            Assert.Equal("Zip archive opened successfully", w.Form.StatusLabel.Text)
+            Assert.Equal("Reasonable Archiver - photos.zip", w.Form.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExtractsTheSelectedEntriesOrAllInsideTheTarget()
+        Using w As New Window
+            Dim zip = MakeZip(w)
+            Dim all = Path.Combine(w.Folder, "out", "all")
+            w.Invoke("DoExtractZipFile", zip, all, New String() {})
+            Assert.Equal("data of sub/b.txt", IO.File.ReadAllText(Path.Combine(all, "sub", "b.txt")))
+            Assert.Equal("data of a.txt", IO.File.ReadAllText(Path.Combine(all, "a.txt")))
+            Assert.False(IO.File.Exists(Path.Combine(w.Folder, "out", "outside.txt")))
+
+            Dim some = Path.Combine(w.Folder, "some")
+            w.Invoke("DoExtractZipFile", zip, some, New String() {"sub/b.txt"})
+            Assert.Equal({Path.Combine(some, "sub", "b.txt")}, Directory.GetFiles(some, "*", SearchOption.AllDirectories))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ConvertsAZipToAnArchiveHoldingItsFiles()
+        Using w As New Window
+            Dim zip = MakeZip(w)
+            w.Form.DoOpenArchive(zip)
+            w.Invoke("DoConvertZipArchive", zip)
+            Dim dialog As NewArchiveForm = w.Field("newArchiveSettingForm")
+            Dim rz = Path.Combine(w.Folder, "photos.rz")
+            Assert.Equal(rz, dialog.NewArchiveTextBox.Text)
+            ' Stops before the add dialog that follows the conversion.
+            w.SetField("AddAfterConvert", False)
+            GetType(NewArchiveForm).GetMethod("OkButton_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dialog, {Nothing, EventArgs.Empty})
+            Window.Pump(w.Form.RZAddFileBgWorker)
+            Dim temp As String = w.Field("archiveExtractPath")
+            Assert.Equal({"a.txt", "b.txt"}, New RZ_Compression.Archiver(rz).list.Select(Function(f) Path.GetFileName(f.fpaths)).OrderBy(Function(n) n))
+            Assert.Equal(Path.Combine(temp, "sub", "b.txt"), w.Listed.Single(Function(p) p.EndsWith("b.txt")))
+            Assert.True(w.Field("isRZ"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub HelpOpensArchiverChmBesideTheProgram()
+        Using w As New Window
+            Dim record = Path.Combine(w.Folder, "opened")
+            Dim viewer = w.Write("viewer", "#!/bin/sh" & vbLf & "echo ""$1"" > '" & record & "'" & vbLf)
+            Process.Start("chmod", "+x '" & viewer & "'").WaitForExit()
+            Environment.SetEnvironmentVariable("MONO_HELP_VIEWER", viewer)
+            w.Invoke("HelpToolStripMenuItem_Click", w.Form.HelpToolStripMenuItem, EventArgs.Empty)
+            Dim waited = Stopwatch.StartNew
+            While Not IO.File.Exists(record) AndAlso waited.Elapsed.TotalSeconds < 10
+                Threading.Thread.Sleep(50)
+            End While
+            Dim chm = IO.File.ReadAllText(record).Trim
+            Assert.Equal(Path.Combine(Path.GetDirectoryName(GetType(MainForm).Assembly.Location), "Archiver.chm"), chm)
+            Assert.Equal("ITSF", Text.Encoding.ASCII.GetString(IO.File.ReadAllBytes(chm), 0, 4))
+        End Using
+    End Sub
+End Class
