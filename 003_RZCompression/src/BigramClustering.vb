@@ -41,7 +41,7 @@ Namespace Global.BigramClustering
         ''' One less the cosine similarity of the two profiles: 0 for the same proportions, 1 when
         ''' no bigram is shared. Two files without bigrams (under two bytes) count as the same.
         ''' </summary>
-        Public Function Distance(ByVal other As ByteBigram) As Double
+        Friend Function Distance(ByVal other As ByteBigram) As Double
             If Norm = 0 OrElse other.Norm = 0 Then Return If(Norm = other.Norm, 0, 1)
             Dim small As ByteBigram = If(Counts.Count <= other.Counts.Count, Me, other)
             Dim large As ByteBigram = If(small Is Me, other, Me)
