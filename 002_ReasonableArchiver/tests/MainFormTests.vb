@@ -55,7 +55,7 @@ Public Class MainFormTests
             Dim dialog As New NewArchiveForm(w.Form, NewArchiveForm.OpenMode.OpenArchive)
             dialog.NewArchiveTextBox.Text = Path.Combine(w.Folder, "new", "n.rz")
             Using holder As New FileStream(held, FileMode.Open, FileAccess.Read, FileShare.None)
-                GetType(NewArchiveForm).GetMethod("OkButton_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dialog, {Nothing, EventArgs.Empty})
+                Window.PressOk(dialog)
                 Window.Pump(w.Form.RZAddFileBgWorker)
             End Using
             Assert.Equal({a, b}, w.Listed)

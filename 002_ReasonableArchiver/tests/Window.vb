@@ -27,6 +27,13 @@ Public Class Window
         Return GetType(MainForm).GetMethod(name, Members).Invoke(Form, args)
     End Function
 
+    ''' <summary>
+    ''' OK in the new-archive dialog, as a click runs it.
+    ''' </summary>
+    Public Shared Sub PressOk(ByVal dialog As NewArchiveForm)
+        GetType(NewArchiveForm).GetMethod("OkButton_Click", Members).Invoke(dialog, {Nothing, EventArgs.Empty})
+    End Sub
+
     Public Shared Sub Pump(ByVal worker As ComponentModel.BackgroundWorker)
         While worker.IsBusy
             Application.DoEvents()

@@ -56,7 +56,7 @@ Public Class ZipAndHelpTests
             Assert.Equal(rz, dialog.NewArchiveTextBox.Text)
             ' Stops before the add dialog that follows the conversion.
             w.SetField("AddAfterConvert", False)
-            GetType(NewArchiveForm).GetMethod("OkButton_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dialog, {Nothing, EventArgs.Empty})
+            Window.PressOk(dialog)
             Window.Pump(w.Form.RZAddFileBgWorker)
             Dim temp As String = w.Field("archiveExtractPath")
             Assert.Equal({"a.txt", "b.txt"}, New RZ_Compression.Archiver(rz).list.Select(Function(f) Path.GetFileName(f.fpaths)).OrderBy(Function(n) n))
