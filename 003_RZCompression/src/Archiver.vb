@@ -69,9 +69,11 @@ Public Class Archiver
     ''' <summary>
     ''' Adds files, mode 1 partial duplicate and 2 exact duplicate. A path already stored is
     ''' replaced in its group; the others are grouped by RZHelper.class_clustering, and a cluster
-    ''' joins the group of its extension or becomes a new group.
+    ''' joins the group of its extension or becomes a new group. A file that is not an RZ archive
+    ''' is left as it is.
     ''' </summary>
     Public Sub Add(ByVal paths() As String, ByVal mode As Integer)
+        CheckArchive()
         Try
             Dim files As New List(Of RZfileinfo)(list)
             Dim fresh As New List(Of String)
@@ -138,9 +140,10 @@ Public Class Archiver
 
     ''' <summary>
     ''' Removes the stored files of these names; names that are not stored are skipped. A group
-    ''' left with no live file is dropped.
+    ''' left with no live file is dropped. A file that is not an RZ archive is left as it is.
     ''' </summary>
     Public Sub Remove(ByVal paths() As String)
+        CheckArchive()
         Try
             Dim files As New List(Of RZfileinfo)(list)
             For Each name In paths
@@ -194,6 +197,10 @@ Public Class Archiver
                 End Using
             Next
         End Using
+    End Sub
+
+    Private Sub CheckArchive()
+        If Not GetFileType() Then Throw New IOException("The file " & path & " is not an RZ archive.")
     End Sub
 
     Private Sub Load()

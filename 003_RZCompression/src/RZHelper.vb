@@ -935,7 +935,7 @@ Public Class RZHelper
                     Next
                     bufferdata4 = Nothing
                     GC.Collect()
-                    If index3 < maxhead_length - 1 And index3 <> -1 Then
+                    If index3 <= maxhead_length - 1 And index3 <> -1 Then
                         ReDim Preserve h_cluster.chunks(maxhead_length)
                         h_cluster.chunks(maxhead_length) = New chunkstruct
                         h_cluster.chunks(maxhead_length).chunk = h_cluster.chunks(s).chunk
@@ -1451,7 +1451,7 @@ Public Class RZHelper
                         End If
                     Next
                     bufferdata4 = Nothing
-                    If index3 < maxhead_length - 1 And index3 <> -1 Then
+                    If index3 <= maxhead_length - 1 And index3 <> -1 Then
                         ReDim Preserve h_cluster.chunks(maxhead_length)
                         h_cluster.chunks(maxhead_length) = New chunkstruct
                         h_cluster.chunks(maxhead_length).chunk = h_cluster.chunks(s).chunk
