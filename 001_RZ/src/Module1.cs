@@ -85,8 +85,7 @@ namespace RZ
                     // Count - 1 + 1 is just Count, so the array exactly fits the folder listing.
                     string[] stringArray = new string[RZHelper.ProcessDirectory(args[3]).Count - 1 + 1];
                     files.CopyTo(stringArray, 0);
-                    // Folder contents are always added with mode 1, whatever mode args[1] gave.
-                    archiver.Add(stringArray, 1);
+                    archiver.Add(stringArray, Conversions.ToInteger(args[1]));
                 }
                 Console.WriteLine(string.Format("The files has been added!"));
             }

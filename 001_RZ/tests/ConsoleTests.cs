@@ -67,6 +67,12 @@ namespace RZ.Tests
             Assert.Equal(f1, File.ReadAllBytes(Path.Combine("out", "f1.bin")));
             Assert.Equal(f3, File.ReadAllBytes(Path.Combine("out", "f3.txt")));
 
+            // Mode 2 holds for a folder too: a file that only begins like another is stored whole.
+            var a = Write(Path.Combine("copies", "a.bin"), 30000, 4);
+            File.WriteAllBytes(Path.Combine("copies", "b.bin"), a.Concat(new byte[1000]).ToArray());
+            Run("a", "2", "w.rz", "copies");
+            Assert.True(new FileInfo("w.rz").Length > 61000);
+
             Assert.EndsWith("The command is not the right format!" + Environment.NewLine, Run("a", "z", "x.rz", "f1.bin"));
             Assert.EndsWith("The command is not the right format!" + Environment.NewLine, Run("a", "1", "y.rz"));
         }
