@@ -602,9 +602,8 @@ Public Class MainForm
 
                 info.SubItems.Add(file.modified_time)
 
-                ' Conversion to Integer rounds; a result beyond Integer range throws
-                ' OverflowException.
-                Dim estimated_compressed_size As Integer = file.original_size * ratio
+                ' Conversion to Long rounds.
+                Dim estimated_compressed_size As Long = file.original_size * ratio
                 info.SubItems.Add(estimated_compressed_size)
 
             Next
@@ -669,7 +668,12 @@ Public Class MainForm
 
                 Dim extractFileList() As String = extractFiles.ToArray(GetType(String))
 
-                DoExtractZipFile(Me.archivePath, targetPath, extractFileList)
+                Try
+                    DoExtractZipFile(Me.archivePath, targetPath, extractFileList)
+                Catch ex As Exception
+                    Me.errorMsgDisplayForm = New ErrorDisplayForm(Me, ex.Message, ex.StackTrace)
+                    Me.errorMsgDisplayForm.Show()
+                End Try
 
             End If
 
@@ -814,15 +818,18 @@ Public Class MainForm
             para.Add(tempPath)
             para.Add(extractFiles.ToArray(GetType(String)))
 
+            Me.threadOk = True
             Me.ZipExtractBgWorker.RunWorkerAsync(para)
 
             While Me.ZipExtractBgWorker.IsBusy
                 Application.DoEvents()
             End While
 
-            For Each file As String In extractFiles
-                System.Diagnostics.Process.Start(System.IO.Path.Combine(tempPath, file))
-            Next
+            If Me.threadOk Then
+                For Each file As String In extractFiles
+                    System.Diagnostics.Process.Start(System.IO.Path.Combine(tempPath, file))
+                Next
+            End If
         End If
     End Sub
 
@@ -980,7 +987,7 @@ Public Class MainForm
             ' Several selected files are confirmed by count, one by name; nothing happens with
             ' none.
             If Me.FileList.SelectedItems.Count > 1 Then
-                If MsgBox("Are you sure to delete selected " + Me.FileList.SelectedItems.Count.ToString + " file(s)?", MsgBoxStyle.Critical + MsgBoxStyle.YesNo + MsgBoxStyle.Question, "Confirm?") = MsgBoxResult.Yes Then
+                If MsgBox("Are you sure to delete selected " + Me.FileList.SelectedItems.Count.ToString + " file(s)?", MsgBoxStyle.YesNo + MsgBoxStyle.Question, "Confirm?") = MsgBoxResult.Yes Then
                     Dim dfiles As New ArrayList
 
 
@@ -1007,7 +1014,7 @@ Public Class MainForm
 
             ElseIf Me.FileList.SelectedItems.Count > 0 Then
 
-                If MsgBox("Are you sure to delete " + Me.FileList.SelectedItems(0).SubItems(ListViewIndex.FileName).Text + "?", MsgBoxStyle.Critical + MsgBoxStyle.YesNo + MsgBoxStyle.Question, "Confirm?") = MsgBoxResult.Yes Then
+                If MsgBox("Are you sure to delete " + Me.FileList.SelectedItems(0).SubItems(ListViewIndex.FileName).Text + "?", MsgBoxStyle.YesNo + MsgBoxStyle.Question, "Confirm?") = MsgBoxResult.Yes Then
 
                     Dim dfiles As New ArrayList
 
@@ -1102,18 +1109,19 @@ Public Class MainForm
     End Sub
 
     Public Sub DoOpenArchive(ByVal _path As String)
+        Dim opened As RZ_Compression.Archiver
         Try
             ' Only IOException is handled; other exceptions from the constructor reach the caller.
-            RZ = New RZ_Compression.Archiver(_path)
+            opened = New RZ_Compression.Archiver(_path)
         Catch ioex As IO.IOException
 
             MsgBox(ioex.Message, MsgBoxStyle.OkOnly, "Operation Terminated")
             Exit Sub
         End Try
 
-        ' Me.RZ already holds the new Archiver here, even if the file is rejected below. Only a
-        ' lowercase ".zip" extension is retried as a zip.
-        If Not RZ.GetFileType() Then
+        ' Me.RZ keeps the archive shown until this file is accepted. Only a lowercase ".zip"
+        ' extension is retried as a zip.
+        If Not opened.GetFileType() Then
             ' check for zip file
             If Path.GetExtension(_path).CompareTo(".zip") = 0 Then
 
@@ -1129,6 +1137,7 @@ Public Class MainForm
             End If
 
         End If
+        RZ = opened
 
         ' if no exception thrown -- file ok to read
         Try
@@ -1160,9 +1169,9 @@ Public Class MainForm
 
     Private Sub RZNewArchiveBgWorker_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles RZNewArchiveBgWorker.DoWork
         ' Progress values are message codes, not percentages: 0 disables the UI, 10 carries the
-        ' new path, 98 means deleting an existing file failed (message only), 99 means creating
-        ' the archive failed. ReportProgress needs WorkerReportsProgress, which the designer sets
-        ' on every worker.
+        ' new path, 98 means deleting an existing file failed (message only, nothing is made), 99
+        ' means creating the archive failed. ReportProgress needs WorkerReportsProgress, which the
+        ' designer sets on every worker.
         Me.RZNewArchiveBgWorker.ReportProgress(0)
 
         Dim targetPath As String = e.Argument
@@ -1172,10 +1181,11 @@ Public Class MainForm
             ' delete file 
             Try
                 ' An existing file at the target is deleted first so the new archive starts empty;
-                ' if that fails, code 98 is reported and creation is still attempted.
+                ' if that fails, code 98 is reported and no archive is made.
                 IO.File.Delete(targetPath)
             Catch ex As Exception
                 Me.RZNewArchiveBgWorker.ReportProgress(98, ex)
+                Exit Sub
             End Try
         End If
 
@@ -1292,14 +1302,13 @@ Public Class MainForm
 
             For Each filename As String In fileArray
                 Try
-                    ' Opening each file for reading weeds out files another process holds; only
-                    ' IOException counts as unreadable, and such files go to FilesNotAdded instead
-                    ' of stopping the run.
+                    ' Opening each file for reading weeds out files another process holds or the
+                    ' user may not read; such files go to FilesNotAdded instead of stopping the run.
                     streamTest = New IO.FileStream(filename, FileMode.Open, FileAccess.Read)
                     streamTest.Close()
 
                     filepaths.Add(filename)
-                Catch ex As IO.IOException
+                Catch ex As Exception When TypeOf ex Is IO.IOException OrElse TypeOf ex Is UnauthorizedAccessException
                     ' file cannot be open
                     Me.allFileValid = False
                     Me.FilesNotAdded.Add(filename)
@@ -1661,30 +1670,31 @@ Public Class MainForm
 
         Dim target As ZipEntry
 
-        ' if selected file no is 0 -- same as extract all
-        If extractFileList.Length = 0 Then
-            ' extract all file
+        Try
+            ' if selected file no is 0 -- same as extract all
+            If extractFileList.Length = 0 Then
+                ' extract all file
 
-            For Each target In z
-                Dim outName As String = extractPath & target.Name
-                ' Entries resolving outside the target folder are skipped without notice.
-                If target.IsFile AndAlso isInsideFolder(_targetPath, outName) Then
-                    SaveFile(z.GetInputStream(target), outName, target.Size, False)
-                End If
-            Next
-        Else
-            ' extract selected files only
-            For Each entry As String In extractFileList
-                target = z.GetEntry(entry)
-                Dim outName As String = extractPath & target.Name
-                If isInsideFolder(_targetPath, outName) Then
-                    SaveFile(z.GetInputStream(target), outName, target.Size, False)
-                End If
-            Next
-        End If
-
-
-        z.Close()
+                For Each target In z
+                    Dim outName As String = extractPath & target.Name
+                    ' Entries resolving outside the target folder are skipped without notice.
+                    If target.IsFile AndAlso isInsideFolder(_targetPath, outName) Then
+                        SaveFile(z.GetInputStream(target), outName, target.Size, False)
+                    End If
+                Next
+            Else
+                ' extract selected files only
+                For Each entry As String In extractFileList
+                    target = z.GetEntry(entry)
+                    Dim outName As String = extractPath & target.Name
+                    If isInsideFolder(_targetPath, outName) Then
+                        SaveFile(z.GetInputStream(target), outName, target.Size, False)
+                    End If
+                Next
+            End If
+        Finally
+            z.Close()
+        End Try
     End Sub
 
     Private Function DoExtractZipArchive(ByVal _sourceZipPath As String) As String
@@ -1798,12 +1808,14 @@ Public Class MainForm
         para.Add(_zipFilePath)
 
         ' start Zip extraction
+        Me.threadOk = True
         Me.ZipExtractBgWorker.RunWorkerAsync(para)
         ' Waits because the next step reads archiveExtractPath, which the worker sets.
         While Me.ZipExtractBgWorker.IsBusy
             ' wait until extraction complete
             Application.DoEvents()
         End While
+        If Not Me.threadOk Then Exit Sub
         ' temp folder path recorded
 
         ' add all files
@@ -1865,9 +1877,10 @@ Public Class MainForm
         End Try
 
         ' if no exception thrown -- file ok to read
+        Dim zipInputStream As ZipInputStream = Nothing
         Try
             ' no exception thrown - handle zip file
-            Dim zipInputStream As New ZipInputStream(File.OpenRead(_zipFilePath))
+            zipInputStream = New ZipInputStream(File.OpenRead(_zipFilePath))
 
             Dim ze As ZipEntry = zipInputStream.GetNextEntry
             Dim zipfilelist As New ArrayList
@@ -1890,14 +1903,13 @@ Public Class MainForm
 
             Me.Text = FormTitle + " - " + Path.GetFileName(_zipFilePath)
 
-
-            zipInputStream.Close()
-
         Catch ex As Exception
             Me.threadError = ex.Message
             Me.threadErrorMsg = ex.StackTrace
             Me.DoShowErrorMsg()
             Me.StatusLabel.Text = Me.TagError
+        Finally
+            If Not zipInputStream Is Nothing Then zipInputStream.Close()
         End Try
     End Sub
 
@@ -1949,7 +1961,7 @@ Public Class MainForm
     ''' <summary>
     ''' One item extracts the whole zip into a new temp folder and leaves its path in
     ''' archiveExtractPath; three items extract the listed entries into item 1, or everything when
-    ''' item 1 is "". No progress or completion handler exists, so callers wait on IsBusy.
+    ''' item 1 is "". Callers wait on IsBusy; an error is shown on completion and clears threadOk.
     ''' </summary>
     Private Sub ZipExtractBgWorker_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles ZipExtractBgWorker.DoWork
         Dim para As ArrayList = CType(e.Argument, ArrayList)
@@ -1967,6 +1979,15 @@ Public Class MainForm
             Me.DoExtractZipArchive(para.Item(0))
         End If
 
+    End Sub
+
+    Private Sub ZipExtractBgWorker_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles ZipExtractBgWorker.RunWorkerCompleted
+        If Not e.Error Is Nothing Then
+            Me.threadOk = False
+            Me.threadError = e.Error.Message
+            Me.threadErrorMsg = e.Error.StackTrace
+            Me.DoShowErrorMsg()
+        End If
     End Sub
 
 

@@ -87,10 +87,10 @@ Public Class NewArchiveForm
             ' path invalid.
             PathVar = False
         End Try
-        ' Rejects empty or relative paths and names with no stem, such as C:\data\.rz. A wrong
-        ' extension is swapped for .rz and the handler returns so the user sees the new path
-        ' before pressing OK again.
-        If newpath Is Nothing Or newpath.Length <= 0 Or Not IO.Path.IsPathRooted(newpath) Or IO.Path.GetFileNameWithoutExtension(newpath).Length <= 0 Then
+        ' Rejects a path already found invalid, empty or relative paths and names with no stem,
+        ' such as C:\data\.rz. A wrong extension is swapped for .rz and the handler returns so the
+        ' user sees the new path before pressing OK again.
+        If Not PathVar OrElse newpath Is Nothing OrElse newpath.Length <= 0 OrElse Not IO.Path.IsPathRooted(newpath) OrElse IO.Path.GetFileNameWithoutExtension(newpath).Length <= 0 Then
             PathVar = False
         ElseIf Not IO.Path.GetExtension(newpath).ToLower.CompareTo(".rz") = 0 Then
             Dim newpath2 = IO.Path.ChangeExtension(newpath, ".rz")
@@ -106,12 +106,11 @@ Public Class NewArchiveForm
                 If Not MsgBox("Overwrite existing archive?" & Environment.NewLine & "This could cause loss of original content.", MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, "Archive already exists") = MsgBoxResult.Yes Then Me.doBrowsing() : Exit Sub
             End If
             Try
-                ' Strips the file name text to get the folder, e.g. C:\data\new.rz gives C:\data\,
-                ' which is created if missing.
-                If Not IO.Directory.Exists(newpath.Replace(IO.Path.GetFileName(newpath), "")) Then _
-                    IO.Directory.CreateDirectory(newpath.Replace(IO.Path.GetFileName(newpath), ""))
+                ' The folder, e.g. C:\data for C:\data\new.rz, is created if missing.
+                If Not IO.Directory.Exists(IO.Path.GetDirectoryName(newpath)) Then _
+                    IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(newpath))
             Catch ex As Exception
-                If MsgBox("Unable to access " & newpath.Replace(IO.Path.GetFileName(newpath), "") & ". Browse for new location?", MsgBoxStyle.YesNo, "Invalid path") = MsgBoxResult.Yes Then Me.doBrowsing()
+                If MsgBox("Unable to access " & IO.Path.GetDirectoryName(newpath) & ". Browse for new location?", MsgBoxStyle.YesNo, "Invalid path") = MsgBoxResult.Yes Then Me.doBrowsing()
                 Exit Sub
             End Try
 

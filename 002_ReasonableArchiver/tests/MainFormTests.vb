@@ -36,12 +36,16 @@ Public Class MainFormTests
         Using w As New Window
             Dim a = w.Write("a.txt", "hello")
             Dim b = w.Write(Path.Combine("sub", "b.txt"), "hello world")
-            w.Open(a, b)
+            Dim archive = w.Open(a, b)
             Assert.Equal({a, b}, w.Listed)
             Dim item = w.Form.FileList.Items(1)
             Assert.Equal({"b.txt", "11"}, {item.SubItems(1).Text, item.SubItems(3).Text})
             Assert.Equal("Archive openned successfully", w.Form.StatusLabel.Text)
             Assert.StartsWith("Total size: ", w.Form.FileInfoStripItem.Text)
+
+            ' A file that is no archive leaves the shown one in use.
+            w.Form.DoOpenArchive(w.Write("notes.zip", "my notes"))
+            Assert.Equal(archive, CType(w.Field("RZ"), RZ_Compression.Archiver).path)
         End Using
     End Sub
 

@@ -17,6 +17,23 @@ Public Class ZipAndHelpTests
         Return zip
     End Function
 
+    ''' <summary>
+    ''' A zip whose one entry, c.txt, has a damaged byte: its checksum no longer matches.
+    ''' </summary>
+    Private Shared Function MakeDamagedZip(ByVal w As Window) As String
+        Dim zip As String = Path.Combine(w.Folder, "damaged.zip")
+        Using s As New ZipOutputStream(IO.File.Create(zip))
+            s.SetLevel(0)
+            s.PutNextEntry(New ZipEntry("c.txt"))
+            Dim data = Text.Encoding.ASCII.GetBytes("data of c.txt")
+            s.Write(data, 0, data.Length)
+        End Using
+        Dim bytes = IO.File.ReadAllBytes(zip)
+        bytes(Text.Encoding.ASCII.GetString(bytes).IndexOf("data of")) = AscW("D")
+        IO.File.WriteAllBytes(zip, bytes)
+        Return zip
+    End Function
+
     <Fact>
     Public Sub OpensAZipAndListsItsEntries()
         Using w As New Window
@@ -42,6 +59,11 @@ Public Class ZipAndHelpTests
             Dim some = Path.Combine(w.Folder, "some")
             w.Invoke("DoExtractZipFile", zip, some, New String() {"sub/b.txt"})
             Assert.Equal({Path.Combine(some, "sub", "b.txt")}, Directory.GetFiles(some, "*", SearchOption.AllDirectories))
+
+            ' A failed extraction lets the zip go.
+            Directory.CreateDirectory(Path.Combine(w.Folder, "held", "a.txt"))
+            Assert.ThrowsAny(Of Exception)(Sub() w.Invoke("DoExtractZipFile", zip, Path.Combine(w.Folder, "held"), New String() {"a.txt"}))
+            Call New FileStream(zip, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close()
         End Using
     End Sub
 
@@ -62,6 +84,12 @@ Public Class ZipAndHelpTests
             Assert.Equal({"a.txt", "b.txt"}, New RZ_Compression.Archiver(rz).list.Select(Function(f) Path.GetFileName(f.fpaths)).OrderBy(Function(n) n))
             Assert.Equal(Path.Combine(temp, "sub", "b.txt"), w.Listed.Single(Function(p) p.EndsWith("b.txt")))
             Assert.True(w.Field("isRZ"))
+
+            ' An entry that fails to extract stops the conversion and is shown.
+            w.Invoke("DoConvertZipArchive", MakeDamagedZip(w))
+            Assert.Same(dialog, w.Field("newArchiveSettingForm"))
+            Dim failed As ErrorDisplayForm = w.Field("errorMsgDisplayForm")
+            Assert.Contains("CRC", failed.MessageLabel.Text)
         End Using
     End Sub
 
