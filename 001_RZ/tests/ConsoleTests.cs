@@ -72,6 +72,8 @@ namespace RZ.Tests
             File.WriteAllBytes(Path.Combine("copies", "b.bin"), a.Concat(new byte[1000]).ToArray());
             Run("a", "2", "w.rz", "copies");
             Assert.True(new FileInfo("w.rz").Length > 61000);
+            Directory.CreateDirectory("empty");
+            Assert.Contains("The files has been added!", Run("a", "1", "w.rz", "empty"));
 
             Assert.EndsWith("The command is not the right format!" + Environment.NewLine, Run("a", "z", "x.rz", "f1.bin"));
             Assert.EndsWith("The command is not the right format!" + Environment.NewLine, Run("a", "1", "y.rz"));

@@ -95,7 +95,7 @@ Public Class Archiver
             Next
             If fresh.Count > 0 Then
                 Dim placed As New HashSet(Of String)
-                For Each cluster In RZHelper.class_clustering(fresh.ToArray)
+                For Each cluster In If(RZHelper.class_clustering(fresh.ToArray), {})
                     Dim members As New List(Of String)
                     For Each p In cluster.paths_in_folder
                         If p IsNot Nothing AndAlso placed.Add(p) Then members.Add(p)

@@ -139,6 +139,7 @@ Public Class RZHelper
         Dim tgy = Now
 
         Dim paths As ReadOnlyCollection(Of String) = RZHelper.ProcessDirectory(path)
+        If paths Is Nothing Then Return cf
 
         Dim cs2(paths.Count - 1) As String
         paths.CopyTo(cs2, 0)
@@ -151,14 +152,12 @@ Public Class RZHelper
         Dim tagFile As String
         Dim cln_number As Integer = 0
         ' index marks the first file of the current extension run. When the extension changes or
-        ' the last file is reached, the run index..ii is clustered and index moves to i.
-        For i = 1 To cs2.Length - 1
-            If fs2.Compare(cs2(i), cs2(index)) <> 0 Or i = cs2.Length - 1 Then
-                ' ii is i - 1 when the run ended because the extension changed, and i itself at
-                ' the last file.
-                ii = IIf(i = cs2.Length - 1, i, i - 1)
-                ' Only runs of two or more files reach DBSCAN here.
-                If ii - index >= 1 Then
+        ' the files end, the run index..ii, ii = i - 1, is clustered and index moves to i.
+        For i = 1 To cs2.Length
+            If i = cs2.Length OrElse fs2.Compare(cs2(i), cs2(index)) <> 0 Then
+                ii = i - 1
+                ' Runs of one file reach DBSCAN too.
+                If ii - index >= 0 Then
                     Dim filebigrams(ii - index) As BigramClustering.ByteBigramInCluster
                     For x = index To ii
                         tagFile = cs2(x)
@@ -174,9 +173,9 @@ Public Class RZHelper
                     Dim prevNC As Integer
 
 
-                    ' Pass -1 first puts every file of the run into one cluster. The later passes
-                    ' add a cluster per ClId only while the number of path slots in cf is below
-                    ' the file count, and they stop once it is reached.
+                    ' Pass -1 first puts every file of the run into one cluster, and pass 0 always
+                    ' follows it. The later passes add a cluster per ClId only while the number of
+                    ' path slots in cf is below the file count, and they stop once it is reached.
                     For y = -1 To nc
 
                         If y = -1 Then
@@ -204,7 +203,7 @@ Public Class RZHelper
                         For z = 0 To cf.Length - 1
                             countfile += cf(z).paths_in_folder.Length
                         Next
-                        If cs2.Length - countfile > 0 Then
+                        If cs2.Length - countfile > 0 OrElse y < 0 Then
                             If y > 0 Then
                                 ReDim Preserve cf(cln_number)
                                 cf(cln_number).clusterid = cln_number
@@ -246,14 +245,13 @@ Public Class RZHelper
         Dim tgy2 = Now
         Dim s2 = "cluster time: " & (Now - tgy).ToString & " - " & (Now - tgy2).ToString
         Debug.Write(s2)
-        ' cf is Nothing when no run of two or more files formed and the folder did not hold
-        ' exactly one file.
+        ' cf is Nothing when the folder holds no file.
         Return cf
     End Function
     ''' <summary>
-    ''' Same grouping over several entries. Folders are expanded with ProcessDirectory, and any
-    ''' other entry is taken as a file path without checking it exists. path must hold at least one
-    ''' entry.
+    ''' Same grouping over several entries. Folders are expanded with ProcessDirectory, an empty one
+    ''' adding nothing, and any other entry is taken as a file path without checking it exists.
+    ''' path must hold at least one entry. cf is Nothing when no file is found.
     ''' </summary>
     Public Shared Function class_clustering(ByVal path() As String) As clusterfiles()
 
@@ -265,7 +263,7 @@ Public Class RZHelper
             csx(0) = path(0)
             filecount = 1
         Else
-            Dim fx = RZHelper.ProcessDirectory(path(0))
+            Dim fx = If(RZHelper.ProcessDirectory(path(0)), New ReadOnlyCollection(Of String)({}))
 
 
             ReDim csx(fx.Count - 1)
@@ -275,7 +273,7 @@ Public Class RZHelper
         End If
         For i = 1 To path.Length - 1
             If DoesFolderExists(path(i)) Then
-                Dim fx = RZHelper.ProcessDirectory(path(i))
+                Dim fx = If(RZHelper.ProcessDirectory(path(i)), New ReadOnlyCollection(Of String)({}))
 
                 ReDim Preserve csx(filecount + fx.Count - 1)
                 For j = 0 To fx.Count - 1
@@ -299,12 +297,12 @@ Public Class RZHelper
         Dim ii As Integer = 0
         Dim tagFile As String
         Dim cln_number As Integer = 0
-        ' Starting at 0 compares the first entry with itself, which closes a run only when csx has
-        ' a single entry.
-        For i = 0 To csx.Length - 1
-            If fs2.Compare(csx(i), csx(index)) <> 0 Or i = csx.Length - 1 Then
-                ii = IIf(i = csx.Length - 1, i, i - 1)
-                ' Single-file runs pass here, unlike in the String overload.
+        ' A run index..i - 1 ends when the extension changes or after the last entry; starting at
+        ' 0 compares the first entry with itself, which ends no run.
+        For i = 0 To csx.Length
+            If i = csx.Length OrElse fs2.Compare(csx(i), csx(index)) <> 0 Then
+                ii = i - 1
+                ' Single-file runs pass here, as in the String overload.
                 If ii - index >= 0 Then
                     Dim filebigrams(ii - index) As BigramClustering.ByteBigramInCluster
                     For x = index To ii
@@ -567,6 +565,7 @@ Public Class RZHelper
                                 End If
                             Else
                                 GC.Collect()
+                                Continue Do
                             End If
                         End If
                     Else
@@ -1354,7 +1353,7 @@ Public Class RZHelper
                         lc_length += BufferSz
                         If addstart <= fs.Length - 1 Then
                             fs.Seek(addstart - count2 * BufferSz, SeekOrigin.Begin)
-                            Dim bufferdata2((count2 * BufferSz + randomnumu)) As Byte
+                            Dim bufferdata2(If(count2 = 0, BufferSz - 1, count2 * BufferSz + randomnumu)) As Byte
 
 
                             fs.Read(bufferdata2, 0, bufferdata2.Length)
