@@ -9,8 +9,7 @@ using Microsoft.VisualBasic.FileIO;
 
 namespace RZ
 {
-    [StandardModule]
-    sealed class Module1
+    static class Module1
     {
         private enum ArgsName
         {
@@ -53,7 +52,7 @@ namespace RZ
                 {
                     // Every branch builds the Archiver the same way from args[2], whether or not
                     // the archive file already exists.
-                    if (Conversions.ToDouble(args[1]) == (double)2)
+                    if (Conversions.ToDouble(args[1]) == 2)
                     {
                         archiver = new Archiver(args[2]);
                     }
@@ -71,31 +70,25 @@ namespace RZ
                 ReadOnlyCollection<string> files = RZHelper.ProcessDirectory(args[3]);
                 if (files == null)
                 {
-                    int index = 3;
-                    int num2 = args.Length - 1;
-                    for (int i = index; i <= num2; i++)
+                    for (int i = 3; i < args.Length; i++)
                     {
                         // The mode from args[1] is converted again for each file. A non-numeric
                         // mode throws here and is reported by the catch below.
                         archiver.Add(args[i], Conversions.ToInteger(args[1]));
-                    };
+                    }
                 }
                 else
                 {
-                    // Count - 1 + 1 is just Count, so the array exactly fits the folder listing.
-                    string[] stringArray = new string[RZHelper.ProcessDirectory(args[3]).Count - 1 + 1];
+                    string[] stringArray = new string[files.Count];
                     files.CopyTo(stringArray, 0);
                     archiver.Add(stringArray, Conversions.ToInteger(args[1]));
                 }
                 Console.WriteLine(string.Format("The files has been added!"));
             }
-            catch (Exception exception1)
+            catch (Exception exception)
             {
-                ProjectData.SetProjectError(exception1);
-                Exception exception = exception1;
                 Console.WriteLine(exception.Message);
                 Console.WriteLine(string.Format("The command is not the right format!"));
-                ProjectData.ClearProjectError();
             }
         }
 
@@ -113,24 +106,21 @@ namespace RZ
                 Archiver archiver = new Archiver(args[1]);
                 if (args.Length > 3)
                 {
-                    // With the VB string comparison a null value equals the empty string, so this
-                    // test passes only when args[2] has no extension. Any argument that looks like
-                    // a file name is rejected as the target path.
-                    if (Operators.CompareString(Path.GetExtension(args[2]), null, false) != 0)
+                    // Any argument that looks like a file name, with an extension, is rejected as
+                    // the target path.
+                    if (Path.GetExtension(args[2]) != "")
                     {
                         Console.WriteLine("Please specify the path.");
                     }
                     else
                     {
                         // The files to extract are args[3] to the end. For example, 5 arguments
-                        // give 5 - 4 + 1 = 2 sources, args[3] and args[4].
-                        string[] sources = new string[args.Length - 4 + 1];
-                        int index = 0;
-                        int num2 = args.Length - 4;
-                        for (int i = index; i <= num2; i++)
+                        // give 5 - 3 = 2 sources, args[3] and args[4].
+                        string[] sources = new string[args.Length - 3];
+                        for (int i = 0; i < sources.Length; i++)
                         {
                             sources[i] = args[3 + i];
-                        };
+                        }
                         archiver.decompress(sources, args[2]);
                     }
                 }
@@ -154,21 +144,18 @@ namespace RZ
 
         public  static void Delete(string[] args)
         {
-            int index = 0;
-            Archiver archiver;
             try
             {
                 if (File.Exists(args[1]))
                 {
-                    archiver = new Archiver(args[1]);
+                    Archiver archiver = new Archiver(args[1]);
                     // The files to delete are args[2] to the end. For example, 4 arguments give 2
                     // names. With only two arguments the array is empty.
-                    string[] files = new string[args.Length - 3 + 1];
-                    int num2 = args.Length - 3;
-                    for (int i = index; i <= num2; i++)
+                    string[] files = new string[args.Length - 2];
+                    for (int i = 0; i < files.Length; i++)
                     {
                         files[i] = args[2 + i];
-                    };
+                    }
                     archiver.Remove(files);
                     Console.WriteLine(string.Format("The files has been deleted!"));
                 }
@@ -177,13 +164,10 @@ namespace RZ
                     Console.WriteLine("error, the file doesn't exist!");
                 }
             }
-            catch (Exception exception1)
+            catch (Exception exception)
             {
-                ProjectData.SetProjectError(exception1);
-                Exception exception = exception1;
                 Console.WriteLine(exception.Message);
                 Console.WriteLine(string.Format("The command is not the right format!"));
-                ProjectData.ClearProjectError();
             }
         }
 
@@ -197,26 +181,25 @@ namespace RZ
             }
             else
             {
-                string a;
                 // The command is lowercased first, so "A" and "a" both select add.
-                a = args[0].ToLower();
-                if (Operators.CompareString(a, "h", false) == 0 || Operators.CompareString(a, "?", false) == 0)
+                string command = args[0].ToLower();
+                if (command == "h" || command == "?")
                 {
                     Help();
                 }
-                else if (Operators.CompareString(a, "a", false) == 0)
+                else if (command == "a")
                 {
                     Add(args);
                 }
                 else
                 {
-                    if (Operators.CompareString(a, "e", false) == 0)
+                    if (command == "e")
                     {
                         Decompress(args);
                     }
                     else
                     {
-                        if (Operators.CompareString(a, "d", false) == 0)
+                        if (command == "d")
                         {
                             Delete(args);
                         }
