@@ -17,7 +17,7 @@ Public Class RZHelper
     ''' <summary>
     ''' A file path with its length, sorted by largeValue.
     ''' </summary>
-    Public Structure F
+    Public Structure FileEntry
         Dim Fpath As String
         Dim Flength As Long
     End Structure
@@ -104,12 +104,12 @@ Public Class RZHelper
     ''' Sorts the first size entries ascending by Flength in place, by exchange. Example: lengths 5,
     ''' 2, 9 become 2, 5, 9. size must not exceed sortfile.Length.
     ''' </summary>
-    Public Shared Sub largeValue(ByVal size As Long, ByRef sortfile() As F)
+    Public Shared Sub largeValue(ByVal size As Long, ByRef sortfile() As FileEntry)
         Dim k As Long = 1
         For i = 0 To size - 1
             For j = k To size - 1
                 If sortfile(i).Flength > sortfile(j).Flength Then
-                    Dim temp As F = sortfile(i)
+                    Dim temp As FileEntry = sortfile(i)
                     sortfile(i) = sortfile(j)
                     sortfile(j) = temp
                 End If
@@ -398,10 +398,8 @@ Public Class RZHelper
             If System.IO.Directory.GetFileSystemEntries(targetDirectory).Length = 0 Then
                 Console.WriteLine("Folder " & targetDirectory & " is empty")
             Else
-                ' IIf(True, ...) always selects SearchAllSubDirectories.
                 files = My.Computer.FileSystem.GetFiles(
-               targetDirectory, CType(IIf(True, FileIO.SearchOption.SearchAllSubDirectories, FileIO.SearchOption.SearchTopLevelOnly),
-               FileIO.SearchOption), "*.*")
+               targetDirectory, FileIO.SearchOption.SearchAllSubDirectories, "*.*")
 
                 ' Process the list of files found in the directory.
                 For Each fileName In files
@@ -465,12 +463,12 @@ Public Class RZHelper
                 Dim tempReader As New BinaryReader(fs(n))
 
                 Dim bufferdata() As Byte = tempReader.ReadBytes(BufferSz)
-                ' randomnum is the position in bufferdata of the marker's last byte, or -1. A
+                ' tagEnd is the position in bufferdata of the marker's last byte, or -1. A
                 ' marker that straddles two reads is not seen, because each buffer is searched on
                 ' its own.
-                Dim randomnum As Integer = Comparetags(bufferdata, tag, randomlength)
+                Dim tagEnd As Integer = Comparetags(bufferdata, tag, randomlength)
 
-                If randomnum = -1 Then
+                If tagEnd = -1 Then
                     m1 += 1
 
                     Intotalfilelength = Intotalfilelength + BufferSz
@@ -481,10 +479,10 @@ Public Class RZHelper
 
                         ' For a full read the left side equals fs(n).Length - m1 * BufferSz, and
                         ' it only shrinks as m1 grows. A file with Length - BufferSz below
-                        ' 83886080 never takes the cut branch, so blocks without a marker pile up
+                        ' MaxLength never takes the cut branch, so blocks without a marker pile up
                         ' into one pending chunk. A longer file takes the branch at m1 = 1, so
                         ' each block without a marker becomes a chunk of exactly BufferSz bytes.
-                        If fs(n).Length - (m1 - 1) * BufferSz - bufferdata.Length < 83886080 Then
+                        If fs(n).Length - (m1 - 1) * BufferSz - bufferdata.Length < MaxLength Then
                             GC.Collect()
                             Continue Do
                         Else
@@ -500,7 +498,7 @@ Public Class RZHelper
                                     ' last byte. Example: BufferSz 4096, m1 = 2 and a marker
                                     ' ending at offset 10 of the current block give a chunk of 2 *
                                     ' 4096 + 10 + 1 = 8203 bytes.
-                                    ReDim bufferdata2(m1 * BufferSz + randomnum)
+                                    ReDim bufferdata2(m1 * BufferSz + tagEnd)
                                 End If
 
                                 fs(n).Read(bufferdata2, 0, bufferdata2.Length)
@@ -646,7 +644,7 @@ Public Class RZHelper
 
                     If Intotalfilelength <= fs(n).Length - 1 Then
                         fs(n).Seek(Intotalfilelength - m1 * BufferSz, SeekOrigin.Begin)
-                        Dim bufferdata2(m1 * BufferSz + randomnum) As Byte
+                        Dim bufferdata2(m1 * BufferSz + tagEnd) As Byte
                         fs(n).Read(bufferdata2, 0, bufferdata2.Length)
                         Intotalfilelength += bufferdata2.Length
                         Dim index As Integer = -1
@@ -701,7 +699,7 @@ Public Class RZHelper
                 bufferdata = Nothing
                 hashMD5 = Nothing
                 tempReader = Nothing
-                randomnum = 0
+                tagEnd = 0
                 GC.Collect()
             Loop
 
@@ -804,12 +802,12 @@ Public Class RZHelper
 
             Dim bufferdata() As Byte = tempReader.ReadBytes(BufferSz)
 
-            Dim randomnum As Integer = Comparetags(bufferdata, tag, randomlength)
+            Dim tagEnd As Integer = Comparetags(bufferdata, tag, randomlength)
             ' The length is re-read on each pass, so later chunks of fs can refer to chunks added
             ' earlier from fs.
             Dim maxhead_length As Integer = h_cluster.chunks.Length
 
-            If randomnum = -1 Then
+            If tagEnd = -1 Then
                 m1 += 1
 
                 Intotalfilelength = Intotalfilelength + BufferSz
@@ -819,7 +817,7 @@ Public Class RZHelper
                 If filelength >= 0 Then
 
 
-                    If fs.Length - (m1 - 1) * BufferSz - bufferdata.Length < 83886080 Then
+                    If fs.Length - (m1 - 1) * BufferSz - bufferdata.Length < MaxLength Then
                         Continue Do
 
                     Else
@@ -835,7 +833,7 @@ Public Class RZHelper
                             If m1 = 0 Then
                                 ReDim bufferdata2(BufferSz - 1)
                             Else
-                                ReDim bufferdata2(m1 * BufferSz + randomnum)
+                                ReDim bufferdata2(m1 * BufferSz + tagEnd)
                             End If
 
                             fs.Read(bufferdata2, 0, bufferdata2.Length)
@@ -975,7 +973,7 @@ Public Class RZHelper
 
                 If Intotalfilelength <= fs.Length - 1 Then
                     fs.Seek(Intotalfilelength - m1 * BufferSz, SeekOrigin.Begin)
-                    Dim bufferdata2(m1 * BufferSz + randomnum) As Byte
+                    Dim bufferdata2(m1 * BufferSz + tagEnd) As Byte
                     fs.Read(bufferdata2, 0, bufferdata2.Length)
                     Intotalfilelength += bufferdata2.Length
                     Dim index As Long = -1
@@ -1333,9 +1331,9 @@ Public Class RZHelper
             ' The length is re-read on each pass, so chunks added earlier from fs are matched too.
             Dim maxhead_length As Long = h_cluster.chunks.Length
 
-            Dim randomnumu As Integer = Comparetags(bufferdata, tags, randomlength)
+            Dim tagEnd As Integer = Comparetags(bufferdata, tags, randomlength)
 
-            If randomnumu = -1 Then
+            If tagEnd = -1 Then
                 count2 += 1
 
                 addstart = addstart + BufferSz
@@ -1344,7 +1342,7 @@ Public Class RZHelper
 
                 If lc_length >= 0 Then
 
-                    If fs.Length - (count2 - 1) * BufferSz - bufferdata.Length < 83886080 Then
+                    If fs.Length - (count2 - 1) * BufferSz - bufferdata.Length < MaxLength Then
                         Continue Do
 
                     Else
@@ -1353,7 +1351,7 @@ Public Class RZHelper
                         lc_length += BufferSz
                         If addstart <= fs.Length - 1 Then
                             fs.Seek(addstart - count2 * BufferSz, SeekOrigin.Begin)
-                            Dim bufferdata2(If(count2 = 0, BufferSz - 1, count2 * BufferSz + randomnumu)) As Byte
+                            Dim bufferdata2(If(count2 = 0, BufferSz - 1, count2 * BufferSz + tagEnd)) As Byte
 
 
                             fs.Read(bufferdata2, 0, bufferdata2.Length)
@@ -1489,7 +1487,7 @@ Public Class RZHelper
 
                 If addstart <= fs.Length - 1 Then
                     fs.Seek(addstart - count2 * BufferSz, SeekOrigin.Begin)
-                    Dim bufferdata2((count2 * BufferSz + randomnumu)) As Byte
+                    Dim bufferdata2((count2 * BufferSz + tagEnd)) As Byte
 
 
                     fs.Read(bufferdata2, 0, bufferdata2.Length)
