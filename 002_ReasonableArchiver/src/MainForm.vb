@@ -176,7 +176,7 @@ Public Class MainForm
                 If Not Me.newArchiveSettingForm Is Nothing Then
                     Me.newArchiveSettingForm.Dispose()
                 End If
-                Me.newArchiveSettingForm = New NewArchiveForm(Me, 1)
+                Me.newArchiveSettingForm = New NewArchiveForm(Me, NewArchiveForm.OpenMode.OpenArchive)
                 Me.newArchiveSettingForm.Show()
                 ' hide init message
                 Me.WelcomeLabel.Visible = False
@@ -623,7 +623,7 @@ Public Class MainForm
         If Not Me.newArchiveSettingForm Is Nothing Then
             Me.newArchiveSettingForm.Dispose()
         End If
-        Me.newArchiveSettingForm = New NewArchiveForm(Me, 0)
+        Me.newArchiveSettingForm = New NewArchiveForm(Me, NewArchiveForm.OpenMode.NewArchive)
         Me.newArchiveSettingForm.Show()
 
     End Sub
@@ -1846,7 +1846,7 @@ Public Class MainForm
         If Not Me.newArchiveSettingForm Is Nothing Then
             Me.newArchiveSettingForm.Dispose()
         End If
-        Me.newArchiveSettingForm = New NewArchiveForm(Me, 2)
+        Me.newArchiveSettingForm = New NewArchiveForm(Me, NewArchiveForm.OpenMode.ConvertArchive)
         Me.AddAfterConvert = True
 
         Me.newArchiveSettingForm.Show()

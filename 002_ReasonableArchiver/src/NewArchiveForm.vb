@@ -117,22 +117,21 @@ Public Class NewArchiveForm
             ' Hides the dialog before handing the path to the main window.
             Me.Hide()
 
-            ' The parent receives 2 for quick mode and 1 for best mode.
             If Me.QuickModeRadioButton.Checked Then
                 If mode = OpenMode.NewArchive Then
-                    parentForm.DoAddArchive(newpath, 2)
+                    parentForm.DoAddArchive(newpath, MainForm.CompressionMode.ExactDuplicate)
                 ElseIf mode = OpenMode.OpenArchive Then
-                    parentForm.DoAddToArchive(newpath, 2)
+                    parentForm.DoAddToArchive(newpath, MainForm.CompressionMode.ExactDuplicate)
                 ElseIf mode = OpenMode.ConvertArchive Then
-                    parentForm.DoAddToConvertedArchive(newpath, 2)
+                    parentForm.DoAddToConvertedArchive(newpath, MainForm.CompressionMode.ExactDuplicate)
                 End If
             ElseIf Me.BestModeRadioButton.Checked Then
                 If mode = OpenMode.NewArchive Then
-                    parentForm.DoAddArchive(newpath, 1)
+                    parentForm.DoAddArchive(newpath, MainForm.CompressionMode.PartialDuplicate)
                 ElseIf mode = OpenMode.OpenArchive Then
-                    parentForm.DoAddToArchive(newpath, 1)
+                    parentForm.DoAddToArchive(newpath, MainForm.CompressionMode.PartialDuplicate)
                 ElseIf mode = OpenMode.ConvertArchive Then
-                    parentForm.DoAddToConvertedArchive(newpath, 1)
+                    parentForm.DoAddToConvertedArchive(newpath, MainForm.CompressionMode.PartialDuplicate)
                 End If
             End If
         End If
